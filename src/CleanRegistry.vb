@@ -8,30 +8,35 @@ Module CleanRegistry
         If Not key Is Nothing Then
             ' With False as the second argument, a missing subkey is skipped without an exception.
             key.DeleteSubKeyTree("MultiBaseCS 34 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 35 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 36 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 37 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 38 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\melrevik GmbH\UpdateManager", True)
@@ -40,6 +45,7 @@ Module CleanRegistry
             ' Only the exact name "MultiBaseCS 3 Referenzlisten-Update" is deleted. The 34 to 38
             ' keys are separate names.
             key.DeleteSubKeyTree("MultiBaseCS 3 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         ' This is the same cleanup in the native 64-bit location.
@@ -47,36 +53,42 @@ Module CleanRegistry
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 34 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 35 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 36 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 37 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 38 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\melrevik GmbH\UpdateManager", True)
 
         If Not key Is Nothing Then
             key.DeleteSubKeyTree("MultiBaseCS 3 Referenzlisten-Update", False)
+            key.Close()
         End If
 
         key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("System\CurrentControlSet\Control", True)
@@ -92,6 +104,7 @@ Module CleanRegistry
                 ' The value is in milliseconds, so 60000 is 60 seconds.
                 key.SetValue("ServicesPipeTimeout", 60000, Microsoft.Win32.RegistryValueKind.DWord)
             End If
+            key.Close()
 
         End If
 
